@@ -40,4 +40,15 @@ Namespace My
             End Get
         End Property
     End Class
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")> _
+        Friend ReadOnly Property Settings() As Global.CnCGraphicsPatch.My.MySettings
+            Get
+                Return Global.CnCGraphicsPatch.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
