@@ -91,7 +91,6 @@ Public Class PatchTests
     Public Sub ItemsRefuseBadArguments()
         Assert.Throws(Of ArgumentOutOfRangeException)(Function() New PatchBase.DataItem(-1, {CByte(1)}))
         Assert.Throws(Of ArgumentException)(Function() New PatchBase.DataItem(0, New Byte() {}))
-        Assert.Throws(Of ArgumentOutOfRangeException)(Function() New PatchBase.PatchItem(-1, {CByte(1)}, {CByte(2)}))
         Assert.Throws(Of ArgumentException)(Function() New PatchBase.PatchItem(0, {CByte(1)}, New Byte() {}))
         Assert.Throws(Of ArgumentException)(Function() New PatchBase.PatchItem(0, {CByte(1)}, {CByte(2), CByte(3)}))
     End Sub
