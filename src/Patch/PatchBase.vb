@@ -96,11 +96,11 @@ Friend MustInherit Class PatchBase
 
             ' Each patch item must end before the last byte of the file. For example, offset
             ' &HAA51F with 4 bytes needs a file longer than &HAA523 bytes.
-            Dim exit_patch As IEnumerable(Of PatchItem) = Me.GetPatchItemsInternal().
+            Dim outside_items As IEnumerable(Of PatchItem) = Me.GetPatchItemsInternal().
               Where(Function(item As PatchItem) _
                       Not (item.Offset >= 0 AndAlso _
                       item.Offset + item.Data.Count < fi.Length))
-            If exit_patch.Any Then
+            If outside_items.Any Then
               Return False
             End If
 
@@ -131,10 +131,10 @@ Friend MustInherit Class PatchBase
   End Property
   Public ReadOnly Property IsOriginal() As Boolean Implements IPatch.IsOriginal
     Get
-      Dim return_items As IEnumerable(Of DataItem) = Me.GetPatchItemsInternal().
+      Dim original_items As IEnumerable(Of DataItem) = Me.GetPatchItemsInternal().
         Select(Function(item As PatchItem) _
                  New DataItem(item.Offset, item.Data))
-      Return Me.ProcessData(False, return_items, AddressOf Me.CompareData)
+      Return Me.ProcessData(False, original_items, AddressOf Me.CompareData)
     End Get
   End Property
   Public Function Patch() As Boolean Implements IPatch.Patch
@@ -144,10 +144,10 @@ Friend MustInherit Class PatchBase
     Return Me.ProcessData(True, patch_items, AddressOf Me.WriteData)
   End Function
   Public Function Restore() As Boolean Implements IPatch.Restore
-    Dim return_items As IEnumerable(Of DataItem) = Me.GetPatchItemsInternal().
+    Dim original_items As IEnumerable(Of DataItem) = Me.GetPatchItemsInternal().
       Select(Function(item As PatchItem) _
                New DataItem(item.Offset, item.Data))
-    Return Me.ProcessData(True, return_items, AddressOf Me.WriteData)
+    Return Me.ProcessData(True, original_items, AddressOf Me.WriteData)
   End Function
 
   <DebuggerStepThrough()>
