@@ -1,6 +1,6 @@
 Public Class frmMain
     Private Const ShowAll As Boolean = False
-    Private m_Dict As New Dictionary(Of Type, String)
+    Private m_PatchNames As New Dictionary(Of Type, String)
     Private m_Language As New Specialized.StringDictionary
 
     ''' <summary>
@@ -54,9 +54,9 @@ Public Class frmMain
         m_Language("PATCHWRONG") = "This patch does not apply to a file in this folder."
 
         'patches
-        m_Dict(GetType(RedAlert2v1006)) = "Red Alert 2 (version 1.006) - Faster Graphics"
-        m_Dict(GetType(TiberianSunEnglishv203)) = "Tiberian Sun (version 2.03) - Faster Graphics"
-        m_Dict(GetType(YurisRevengev1001)) = "Yuri's Revenge (version 1.001) - Faster Graphics"
+        m_PatchNames(GetType(RedAlert2v1006)) = "Red Alert 2 (version 1.006) - Faster Graphics"
+        m_PatchNames(GetType(TiberianSunEnglishv203)) = "Tiberian Sun (version 2.03) - Faster Graphics"
+        m_PatchNames(GetType(YurisRevengev1001)) = "Yuri's Revenge (version 1.001) - Faster Graphics"
 
         'German
         If System.Threading.Thread.CurrentThread.CurrentUICulture.Name.StartsWith("de") Then
@@ -70,9 +70,9 @@ Public Class frmMain
             m_Language("PATCHWRONG") = "Dieser Patch trifft auf keine Datei im Verzeichnis zu."
 
             'patches
-            m_Dict(GetType(RedAlert2v1006)) = "Alarmstufe Rot 2 (Version 1.006) - Schnellere Grafik"
-            m_Dict(GetType(TiberianSunEnglishv203)) = "Operation: Tiberian Sun (Version 2.03) - Schnellere Grafik"
-            m_Dict(GetType(YurisRevengev1001)) = "Yuris Rache (Version 1.001) - Schnellere Grafik"
+            m_PatchNames(GetType(RedAlert2v1006)) = "Alarmstufe Rot 2 (Version 1.006) - Schnellere Grafik"
+            m_PatchNames(GetType(TiberianSunEnglishv203)) = "Operation: Tiberian Sun (Version 2.03) - Schnellere Grafik"
+            m_PatchNames(GetType(YurisRevengev1001)) = "Yuris Rache (Version 1.001) - Schnellere Grafik"
         End If
     End Sub
 
@@ -86,8 +86,8 @@ Public Class frmMain
                     Dim patch As Patch.IPatch = TryCast(constr.Invoke(Nothing), Patch.IPatch)
                     If patch IsNot Nothing AndAlso patch.Applies Then
                         Dim text As String = Nothing
-                        ' A patch type with no entry in m_Dict is shown under its class name.
-                        If Not m_Dict.TryGetValue(t, text) Then
+                        ' A patch type with no entry in m_PatchNames is shown under its class name.
+                        If Not m_PatchNames.TryGetValue(t, text) Then
                             text = t.Name
                         End If
                         cboPatches.Items.Add(New DataContainer(Of Patch.IPatch)(patch, text))
